@@ -96,6 +96,7 @@ Class tenSettings
 	End Function
 
 	Private Sub tenLog(ByVal ifaceName As String, ByVal logText As String)
+		Console.Error.WriteLine(ifaceName & ": " & logText)
 	End Sub
 
 	Private Sub SetIni(ByRef strSection As String, ByRef strKey As String, ByRef strValue As String)
