@@ -109,8 +109,6 @@ Class tenSettings
 		Dim lngGet As Integer
 		Dim strReturned As String
 
-		strReturned = ""
-
 		strReturned = New String(Chr(0), 500)
 		lngGet = GetPrivateProfileString(strSection, strKey, "", strReturned, 500, Me.IniFile)
 		' The API returns nSize - 1 when it truncates, so 499 means the 500-character buffer
