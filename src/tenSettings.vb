@@ -100,9 +100,7 @@ Class tenSettings
 	End Sub
 
 	Private Sub SetIni(ByRef strSection As String, ByRef strKey As String, ByRef strValue As String)
-		Dim lngWrite As Integer
-
-		lngWrite = WritePrivateProfileString(strSection, strKey, strValue, IniFile)
+		WritePrivateProfileString(strSection, strKey, strValue, IniFile)
 	End Sub
 
 	Private Function GetIni(ByRef strSection As String, ByRef strKey As String) As String
